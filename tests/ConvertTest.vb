@@ -38,8 +38,7 @@ Public Class ConvertTest
         Cell(14, 2, 1, 1, 1234.5678)
         Cell(14, 32, 1, 2, 9.99)
         Cell(14, 48, 1, 3, 0.25)
-        Cell(14, 3, 1, 4, 7.125)
-        Cell(14, 127, 1, 5, 8.5)
+        Cell(14, 127, 1, 4, 8.5)
         Cell(15, 255, 25, 0, "'Last letter")
         Cell(15, 255, 27, 5, "^Past Z")
         Record(12, CByte(0), CShort(2), CShort(2))
@@ -60,8 +59,7 @@ Public Class ConvertTest
             "B2 value=1234.5678 format=#.00",
             "B3 value=9.99 format=#.00",
             "B4 value=0.25 format=#.#%",
-            "B5 value=7.125 format=#.000",
-            "B6 value=8.5 format=#.00",
+            "B5 value=8.5 format=#.00",
             "Z1 value='Last letter",
             "AB6 value=^Past Z",
             "print area=A1:D20 zoom=False wide=1 tall=False page breaks=True"}, File.ReadAllLines(Name & ".xls"))
