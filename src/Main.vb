@@ -35,7 +35,7 @@ Module Main
         If lsok = False Then
             MsgBox("Excell could not be loaded")
         Else
-            Dim InputFile As New FileStream(saSourceFile & ".wk1", FileMode.Open)
+            Dim InputFile As New FileStream(saSourceFile & ".wk1", FileMode.Open, FileAccess.Read)
             If InputFile.CanRead = False Then
                 MsgBox("Source File IO Error")
             Else

@@ -50,7 +50,10 @@ Public Class ConvertTest
         Dim Name As String = Path.Combine(Folder, "sheet")
         File.WriteAllBytes(Name & ".wk1", Sheet.ToArray())
 
-        AppDomain.CurrentDomain.ExecuteAssembly(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QaExcel.exe"), {Name})
+        ' The sheet stays open for reading elsewhere, as in the program that made it.
+        Using OpenElsewhere As New FileStream(Name & ".wk1", FileMode.Open, FileAccess.Read, FileShare.Read)
+            AppDomain.CurrentDomain.ExecuteAssembly(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QaExcel.exe"), {Name})
+        End Using
 
         Assert.Equal({
             "B1 value=3.5 format=#",
