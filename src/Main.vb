@@ -32,7 +32,7 @@ Module Main
         Dim lsOk As Boolean = Nothing
 
         Excel_Init(lsOk, xlApp, xlWorkBook, xlWorkSheet)
-        If lsok = False Then
+        If lsOk = False Then
             MsgBox("Excell could not be loaded")
         Else
             Dim InputFile As New FileStream(saSourceFile & ".wk1", FileMode.Open, FileAccess.Read)
