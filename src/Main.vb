@@ -132,7 +132,7 @@ Module Main
                                     ' yields "#". Any code other than 32 and 48, including 127 and
                                     ' 255, gets two places.
                                     Case Is < FormatCode._Currency
-                                        If nFmtCode = 0 Then
+                                        If nFmtCode = FormatCode._Fixed Then
                                             cFormat = "#"
                                         Else
                                             cFormat = "#." & StrDup(nFmtCode, "0")
