@@ -45,7 +45,6 @@ Module Main
                 xlWorkBook.Activate()
 
                 Dim cFontName As String = "Courier"
-                Dim rData As Object
                 Dim nFontSize As Integer = 10
                 Dim IsFontBold As Boolean = True
                 Dim cFormat As String = ""
@@ -61,7 +60,7 @@ Module Main
 
                     Select Case nRecordType
                         Case OpCode.BOF
-                            rData = BR.ReadBytes(nRecordLen)
+                            BR.ReadBytes(nRecordLen)
 
                         Case OpCode.EOF
                             Exit While
@@ -160,7 +159,7 @@ Module Main
 
                         Case Else
                             ' BOF and unknown records are skipped by their stated length.
-                            rData = BR.ReadBytes(nRecordLen)
+                            BR.ReadBytes(nRecordLen)
                     End Select
                 End While
                 InputFile.Close()
