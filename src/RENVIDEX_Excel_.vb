@@ -89,10 +89,7 @@ Module RENVIDEX_Excel_
     ''' 1-based row number.
     ''' </summary>
     Function CellAddress(ByVal iRow As Integer, ByVal iCol As Integer) As String
-        Dim R As String
-
-        R = code.i2ExcelCol(iCol) & iRow.ToString().Trim()
-        CellAddress = R
+        CellAddress = code.i2ExcelCol(iCol) & iRow.ToString().Trim()
 
     End Function
 
